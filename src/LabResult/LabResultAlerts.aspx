@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" CodeFile="LabResultAlerts.aspx.vb" Inherits="LabResult_LabResultAlerts" %>
+<%@ Page Language="VB" AutoEventWireup="false" CodeBehind="LabResultAlerts.aspx.vb" Inherits="LabResult_LabResultAlerts" %>
 
 <!DOCTYPE html>
 <html xmlns="http://www.w3.org/1999/xhtml">
@@ -36,13 +36,13 @@
                     <table align="left" border="0" cellpadding="0" cellspacing="0">
                         <tr>
                             <td>
-                                <asp:RadioButton CssClass="rad_Common" ID="rbtnAbnormal" runat="server" />
+                                <asp:RadioButton CssClass="rad_Common" ID="rbtnAbnormal" runat="server" GroupName="Status" />
                                 <label id="txtAbnormal" for="rbtnAbnormal">
                                     Abnormal</label>
-                                     <asp:RadioButton CssClass="rad_Common" ID="rbtnPanic" runat="server" />
+                                     <asp:RadioButton CssClass="rad_Common" ID="rbtnPanic" runat="server" GroupName="Status" />
                                 <label id="txtPanic" for="rbtnPanic">
                                     Panic</label>
-                                    <asp:RadioButton ID="rbtnAll" runat="server" CssClass="rad_Common" />
+                                    <asp:RadioButton ID="rbtnAll" runat="server" CssClass="rad_Common" GroupName="Status" />
                                 <label for="rbtnAll">
                                     All</label>&nbsp;&nbsp;&nbsp;<label for="txtFromDate">
                                         From:</label>&nbsp;<input class="Search" type="text" id="txtFromDate" runat="server" />
@@ -68,9 +68,19 @@
                         <div id="DivContentList" runat="server" style="height: 100%; width: 100%;">
                             <asp:Repeater ID="RptLabAlerts" runat="server">
                                 <HeaderTemplate>
+                                    <table class="tblList">
+                                        <thead>
+                                            <tr>
+                                                <th>Sl No</th><th>Bill Date</th><th>Patient No</th><th>Patient Name</th>
+                                                <th>Age / Gender</th><th>Bill No</th><th>Billed Procedure</th><th>Test Name</th>
+                                                <th>Result</th><th>Abnormal Range</th><th>Panic Range</th><th>Entry Date</th>
+                                                <th>Lab Technician</th><th class="TDSTATUS1">Status</th>
+                                            </tr>
+                                        </thead>
+                                        <tbody>
                                 </HeaderTemplate>
                                 <ItemTemplate>
-                                                                           <tr id="TrRow" runat="server" class="trRow">
+                                                                           <tr id="TrRow" class="trRow">
                                         <td class="btnTd">
                                                 <%#Convert.ToString(Container.ItemIndex + 1, System.Globalization.CultureInfo.CurrentCulture)%>
                                                 <input id="hidSlno" type="hidden" runat="server" value="<%#Convert.ToString(Container.ItemIndex + 1, System.Globalization.CultureInfo.CurrentCulture)%>" />
