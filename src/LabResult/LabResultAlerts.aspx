@@ -68,7 +68,7 @@
                         <div id="DivContentList" runat="server" style="height: 100%; width: 100%;">
                             <asp:Repeater ID="RptLabAlerts" runat="server">
                                 <HeaderTemplate>
-                                    <table class="tblList">
+                                    <table>
                                         <thead>
                                             <tr>
                                                 <th>Sl No</th><th>Bill Date</th><th>Patient No</th><th>Patient Name</th>
