@@ -18,12 +18,10 @@ function addDatePicker(id) {
     picker.className = 'datePicker';
     picker.tabIndex = -1;
     picker.addEventListener('change', function () {
-        var part = picker.value.split('-');
-        if (part.length === 3) field.value = part[2] + '/' + part[1] + '/' + part[0];
+        if (picker.value) field.value = picker.value.split('-').reverse().join('/');
     });
     field.addEventListener('click', function () {
-        var part = field.value.split('/');
-        picker.value = part.length === 3 ? part[2] + '-' + part[1] + '-' + part[0] : '';
+        picker.value = field.value.split('/').reverse().join('-');
         picker.showPicker();
     });
     field.parentNode.insertBefore(picker, field.nextSibling);
