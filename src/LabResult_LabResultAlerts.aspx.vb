@@ -63,8 +63,7 @@ Public Class LabResult_LabResultAlerts
             Dim strStatus As Integer = 0
             Dim dtPanicDate As New Date
             Dim strpanicDate As String = ""
-            ' An empty date only shows a warning. The query still runs with the default Date value
-            ' in its place.
+            ' An empty date shows a warning and leaves the list as it was, without a search.
             If txtFromDate.Value.Trim.Length > 0 Then
                 ' A date that fails to parse throws, so the Catch below logs it and shows the
                 ' generic loading error.
@@ -74,6 +73,7 @@ Public Class LabResult_LabResultAlerts
             Else
                 _genFn.RunScript(Me, "ShowError('Warning','Please enter From date ');", True)
                 txtFromDate.Focus()
+                Exit Sub
             End If
 
             Dim dtAbnormalFromDate As New Date
@@ -84,6 +84,7 @@ Public Class LabResult_LabResultAlerts
             Else
                 _genFn.RunScript(Me, "ShowError('Warning','Please enter To date ');", True)
                 txtToDate.Focus()
+                Exit Sub
             End If
 
             ' A reqType of "Panic" or "Abnormal" from the address preselects the status only once,

@@ -83,10 +83,16 @@ Public Class LabResultAlertsTests
     End Sub
 
     <Fact>
-    Public Sub AnEmptyDateWarnsAndAnInvalidDateIsLogged()
+    Public Sub AnEmptyDateWarnsWithoutSearchingAndAnInvalidDateIsLogged()
+        AddResult("EarlierPanic", Date.Today.AddDays(-3), 4)
         Dim page = SignIn()
-        Assert.Contains("ShowError('Warning','Please enter From date ');", Search(page, "rbtnAll", "", DateText(Date.Today)))
-        Assert.Contains("ShowError('Warning','Please enter To date ');", Search(page, "rbtnAll", DateText(Date.Today), ""))
+        Dim noFrom = Search(page, "rbtnAll", "", DateText(Date.Today))
+        Assert.Contains("ShowError('Warning','Please enter From date ');", noFrom)
+        Assert.Empty(Rows(noFrom))
+        Dim listed = Search(page, "rbtnAll", DateText(Date.Today.AddDays(-3)), DateText(Date.Today))
+        Dim noTo = Search(listed, "rbtnAll", DateText(Date.Today.AddDays(-3)), "")
+        Assert.Contains("ShowError('Warning','Please enter To date ');", noTo)
+        Assert.Equal({"EarlierPanic:Panic"}, Rows(noTo))
         Dim logFile = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../src/App_Data/error.log")
         Dim linesBefore = If(IO.File.Exists(logFile), IO.File.ReadAllLines(logFile).Length, 0)
         Assert.Contains("ShowError('Warning','Error on loading repeater');", Search(page, "rbtnAll", DateText(Date.Today), "31/02/2026"))
