@@ -61,13 +61,13 @@ Public Class LabResult_LabResultAlerts
             Dim dtMainData As New DataTable
             ' Status codes sent to the query: 0 panic, 1 abnormal, 2 all.
             Dim strStatus As Integer = 0
-            Dim dtPanicDate As New Date
+            Dim dtFromDate As New Date
             Dim strpanicDate As String = ""
             ' An empty date shows a warning and leaves the list as it was, without a search.
             If txtFromDate.Value.Trim.Length > 0 Then
                 ' A date that fails to parse throws, so the Catch below logs it and shows the
                 ' generic loading error.
-                If Not _genFn.ConvertToDate(txtFromDate.Value.Trim, dtPanicDate, "dd/MM/yyyy") Then
+                If Not _genFn.ConvertToDate(txtFromDate.Value.Trim, dtFromDate, "dd/MM/yyyy") Then
                     Throw New Exception("Invalid From date format")
                 End If
             Else
@@ -76,9 +76,9 @@ Public Class LabResult_LabResultAlerts
                 Exit Sub
             End If
 
-            Dim dtAbnormalFromDate As New Date
+            Dim dtToDate As New Date
             If txtToDate.Value.Trim.Length > 0 Then
-                If Not _genFn.ConvertToDate(txtToDate.Value.Trim, dtAbnormalFromDate, "dd/MM/yyyy") Then
+                If Not _genFn.ConvertToDate(txtToDate.Value.Trim, dtToDate, "dd/MM/yyyy") Then
                     Throw New Exception("Invalid To date format")
                 End If
             Else
@@ -106,7 +106,7 @@ Public Class LabResult_LabResultAlerts
             ElseIf rbtnAll.Checked Then
                 strStatus = 2
             End If
-            dtMainData = objLabResult.GetLabTestAlertDetails(CStr(Session("HoCode")), dtPanicDate, dtAbnormalFromDate, strStatus)
+            dtMainData = objLabResult.GetLabTestAlertDetails(CStr(Session("HoCode")), dtFromDate, dtToDate, strStatus)
             If dtMainData.Rows.Count > 0 Then
                 RptLabAlerts.DataSource = dtMainData
                 RptLabAlerts.DataBind()
