@@ -62,7 +62,6 @@ Public Class LabResult_LabResultAlerts
             ' Status codes sent to the query: 0 panic, 1 abnormal, 2 all.
             Dim strStatus As Integer = 0
             Dim dtFromDate As New Date
-            Dim strpanicDate As String = ""
             ' An empty date shows a warning and leaves the list as it was, without a search.
             If txtFromDate.Value.Trim.Length > 0 Then
                 ' A date that fails to parse throws, so the Catch below logs it and shows the
@@ -115,8 +114,6 @@ Public Class LabResult_LabResultAlerts
             Else
                 ' Binding Nothing clears rows left from an earlier search before the no-content
                 ' panel is shown.
-                RptLabAlerts.DataSource = Nothing
-                RptLabAlerts.DataBind()
                 RptLabAlerts.DataSource = Nothing
                 RptLabAlerts.DataBind()
                 DivNoContent.Visible = True
