@@ -27,18 +27,6 @@ Public Class LabResult_LabResultAlerts
 
     Dim _genFn As New GenFunction
 
-    Protected ReadOnly Property Profile() As Global.System.Web.Profile.DefaultProfile
-        Get
-            Return CType(Me.Context.Profile, Global.System.Web.Profile.DefaultProfile)
-        End Get
-    End Property
-
-    Protected ReadOnly Property ApplicationInstance() As Global.ASP.global_asax
-        Get
-            Return CType(Me.Context.ApplicationInstance, Global.ASP.global_asax)
-        End Get
-    End Property
-
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         ' Registered on every load, postbacks included, so the date scripts run after each round
         ' trip.
